@@ -27,8 +27,10 @@ Public Class FormMain
         ' I AM NOT SURE that it is correct to use the followings.
         ' To make sure that we can catch the ending event
         vstoInstaller.EnableRaisingEvents = True
+        ' The handler runs on the form's thread.
+        vstoInstaller.SynchronizingObject = Me
         ' The form stays hidden until this handler fires. It shows the message and closes the main
-        ' form, which ends the application.
+        ' form, which ends the application, or shows the form again when the installer failed.
         AddHandler vstoInstaller.Exited, AddressOf Process4UninstallVsto_Exited
         vstoInstaller.Start()
     End Sub
@@ -42,6 +44,7 @@ Public Class FormMain
         ' I AM NOT SURE that it is correct to use the followings.
         ' To make sure that we can catch the ending event
         vstoInstaller.EnableRaisingEvents = True
+        vstoInstaller.SynchronizingObject = Me
         AddHandler vstoInstaller.Exited, AddressOf Process4InstallVsto_Exited
         vstoInstaller.Start()
     End Sub
@@ -60,6 +63,9 @@ Public Class FormMain
         s6 = s5.CreateSubKey("44c6265c-29e7-45fb-93c7-d3e0216be2f1")
         s6.SetValue("Url", "file:///" + curDir.Replace("\", "/") + "/vsto/PPtFigureAssist.vsto", RegistryValueKind.String)
         s6.SetValue("PublicKey", "<RSAKeyValue><Modulus>uUhK2SA11HZC9gTDtCixrsidkP0usAI6NNFf9CIFWs65mASIkL9f1xGZjQXteka7uhJgbuql6T9UcWpcbK7LT5ypu8TKtOQy1zMyzYJeSgaDmBQPs8y2TEY+k7aFKBhv/OuAxCkijhb+yWiZ07pSqM+SBADFyGQCWcTG7kBgCDE=</Modulus><Exponent>AQAB</Exponent></RSAKeyValue>", RegistryValueKind.String)
+        For Each s In {s6, s5, s4, s3, s2, s1}
+            s.Close()
+        Next
     End Sub
 
     Private Sub AddRegistryKey4VSI_en()
@@ -74,6 +80,9 @@ Public Class FormMain
         s6 = s5.CreateSubKey("5dea499d-f357-4eba-be39-1cc0d88f5448")
         s6.SetValue("Url", "file:///" + curDir.Replace("\", "/") + "/vsto/PPtFigureAssist_en.vsto", RegistryValueKind.String)
         s6.SetValue("PublicKey", "<RSAKeyValue><Modulus>zh0TWtBlu+PEazGZTC170eqQt0wf3YxvNQZ7R+Qcr5d0dUEGABIu9wB7Bbs4PC2WPpbPN/OGNHMM1HDIR9ks6GN9cadFqmPBcn1vh8NW3IdcMz0Fru6jf+YOqSGWKm2C5Z1p5+6ukfceGdutmHcpUsr4aCLlFXqKnM/y3mwp7+E=</Modulus><Exponent>AQAB</Exponent></RSAKeyValue>", RegistryValueKind.String)
+        For Each s In {s6, s5, s4, s3, s2, s1}
+            s.Close()
+        Next
     End Sub
 
     Private Function CheckFileExistence(ByVal fPath As String)
@@ -84,12 +93,20 @@ Public Class FormMain
         End If
     End Function
 
-    Private Sub InstallVstoRuntimeViaSetupExe()
+    Private Function InstallVstoRuntimeViaSetupExe() As Boolean
         Dim setup As New Process()
         setup.StartInfo.FileName = curDir + "\vsto\setup.exe"
-        setup.Start()
+        ' A missing setup.exe, or elevation that the user declines, is told and ends the run here.
+        Try
+            setup.Start()
+        Catch ex As System.ComponentModel.Win32Exception
+            Me.Activate()
+            MessageBox.Show(My.Resources.PfaString.msgVstoInstallFail & ControlChars.CrLf & setup.StartInfo.FileName, My.Resources.PfaString.msgInfo, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+            Return False
+        End Try
         setup.WaitForExit()
-    End Sub
+        Return True
+    End Function
 
     Private Function CheckRegistry4VSTOruntime32Bit() As Boolean
         ' VSTO 4.0 run time
@@ -237,14 +254,30 @@ Public Class FormMain
 
     ' Process.Exited event handler
     Private Sub Process4InstallVsto_Exited(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim exitCode As Integer = CType(sender, Process).ExitCode
+        CType(sender, Process).Dispose()
         Me.Activate()
+        If exitCode <> 0 Then
+            MessageBox.Show(My.Resources.PfaString.msgVstoAddinInstallFail & ControlChars.CrLf & exitCode, My.Resources.PfaString.msgInfo, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+            Me.Show()
+            UpdateCtrls()
+            Exit Sub
+        End If
         MessageBox.Show(My.Resources.PfaString.msgVstoAddinInstallSuccess, My.Resources.PfaString.msgInfo, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
         Me.Close()
     End Sub
 
     ' Process.Exited event handler
     Private Sub Process4UninstallVsto_Exited(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim exitCode As Integer = CType(sender, Process).ExitCode
+        CType(sender, Process).Dispose()
         Me.Activate()
+        If exitCode <> 0 Then
+            MessageBox.Show(My.Resources.PfaString.msgVstoAddinUninstallFail & ControlChars.CrLf & exitCode, My.Resources.PfaString.msgInfo, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+            Me.Show()
+            UpdateCtrls()
+            Exit Sub
+        End If
         MessageBox.Show(My.Resources.PfaString.msgVstoAddinUninstallSuccess, My.Resources.PfaString.msgInfo, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
         Me.Close()
     End Sub
@@ -262,9 +295,10 @@ Public Class FormMain
                 ' This blocks until setup.exe exits. Afterwards the handler returns without
                 ' installing the add-in, so the user clicks Install again once the runtime is
                 ' present.
-                InstallVstoRuntimeViaSetupExe()
-                Me.Activate()
-                MessageBox.Show(My.Resources.PfaString.msgVstoInstallComplete, My.Resources.PfaString.msgInfo, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+                If InstallVstoRuntimeViaSetupExe() Then
+                    Me.Activate()
+                    MessageBox.Show(My.Resources.PfaString.msgVstoInstallComplete, My.Resources.PfaString.msgInfo, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+                End If
             End If
 
             Me.Show()
@@ -308,9 +342,10 @@ Public Class FormMain
             'Continue with checking PPt Addin installation
         Else
             If dlgOK = MessageBox.Show(My.Resources.PfaString.msgVstoInstallPrompt, My.Resources.PfaString.msgInfo, MessageBoxButtons.OKCancel, MessageBoxIcon.Asterisk) Then
-                InstallVstoRuntimeViaSetupExe()
-                Me.Activate()
-                MessageBox.Show(My.Resources.PfaString.msgVstoInstallComplete, My.Resources.PfaString.msgInfo, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+                If InstallVstoRuntimeViaSetupExe() Then
+                    Me.Activate()
+                    MessageBox.Show(My.Resources.PfaString.msgVstoInstallComplete, My.Resources.PfaString.msgInfo, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
+                End If
             End If
 
             Me.Show()

@@ -93,5 +93,23 @@ Namespace My.Resources
                 Return ResourceManager.GetString("msgVstoAddinUninstallFailVstoPathNotExisted")
             End Get
         End Property
+
+        Friend ReadOnly Property msgVstoInstallFail() As String
+            Get
+                Return ResourceManager.GetString("msgVstoInstallFail")
+            End Get
+        End Property
+
+        Friend ReadOnly Property msgVstoAddinInstallFail() As String
+            Get
+                Return ResourceManager.GetString("msgVstoAddinInstallFail")
+            End Get
+        End Property
+
+        Friend ReadOnly Property msgVstoAddinUninstallFail() As String
+            Get
+                Return ResourceManager.GetString("msgVstoAddinUninstallFail")
+            End Get
+        End Property
     End Module
 End Namespace

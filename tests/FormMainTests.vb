@@ -14,6 +14,8 @@ Public Class FormMainTests
     Private WithEvents answerer As New Timer With {.Interval = 100}
 
     Sub New()
+        ' As under a debugger on Windows: the form may only be touched from its own thread.
+        Control.CheckForIllegalCrossThreadCalls = True
         Registry.CurrentUser.DeleteSubKeyTree("Software\Microsoft", False)
         Registry.LocalMachine.DeleteSubKeyTree("SOFTWARE\Microsoft", False)
         Dim here As String = AppDomain.CurrentDomain.BaseDirectory
@@ -116,9 +118,15 @@ Public Class FormMainTests
         Assert.Null(Registry.LocalMachine.OpenSubKey(RuntimeKey))
         Assert.True(form.Visible)
 
+        File.Delete(Path.Combine(VstoDir, "setup.exe"))
+        Click(form, "btnInstall", "OK", "OK")
+        Assert.Equal(Msg("msgVstoInstallFail") & vbCrLf & Application.StartupPath & "\vsto\setup.exe", shown.Last())
+        Assert.True(form.Visible)
+
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "setup.exe"), Path.Combine(VstoDir, "setup.exe"))
         Click(form, "btnInstall", "OK", "OK")
         Assert.NotNull(Registry.LocalMachine.OpenSubKey(RuntimeKey))
-        Assert.Equal({Msg("msgVstoInstallPrompt"), Msg("msgVstoInstallPrompt"), Msg("msgVstoInstallComplete")}, shown)
+        Assert.Equal({Msg("msgVstoInstallPrompt"), Msg("msgVstoInstallPrompt"), Msg("msgVstoInstallFail"), Msg("msgVstoInstallPrompt"), Msg("msgVstoInstallComplete")}, shown.Select(Function(t) t.Split(ChrW(13))(0)))
         Assert.True(form.Visible)
         Assert.True(Btn(form, "btnInstall").Enabled)
     End Sub
@@ -163,6 +171,13 @@ Public Class FormMainTests
         File.Delete(Path.Combine(VstoDir, "PPtFigureAssist.vsto"))
         Click(form, button, confirm.Concat({"OK"}).ToArray())
         Assert.Equal(Msg(failure & "VstoPathNotExisted") & vbCrLf & Application.StartupPath & "\vsto\PPtFigureAssist.vsto", shown.Last())
+        Assert.True(form.Visible)
+        Assert.True(Btn(form, button).Enabled)
+
+        ' The installer fails on a manifest it can't read: its exit code is shown, not success.
+        File.WriteAllText(Path.Combine(VstoDir, "PPtFigureAssist.vsto"), "not a manifest")
+        Click(form, button, confirm.Concat({"OK"}).ToArray())
+        Assert.Equal(Msg(failure) & vbCrLf & "1", shown.Last())
         Assert.True(form.Visible)
         Assert.True(Btn(form, button).Enabled)
     End Sub

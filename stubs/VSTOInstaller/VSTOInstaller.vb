@@ -15,12 +15,13 @@ Module VSTOInstaller
         Dim vstoPath As String = System.IO.Path.GetFullPath(args(1).Replace("\", "/"))
         Dim addinName As String = System.IO.Path.GetFileNameWithoutExtension(vstoPath)
 
+        ' Both read the manifest: one that isn't XML ends the run with a nonzero exit code.
+        Dim manifest = XDocument.Load(vstoPath).Root
         If args(0) = "/u" Then
             Registry.CurrentUser.DeleteSubKeyTree(AddinsKey & addinName, False)
             Return 0
         End If
 
-        Dim manifest = XDocument.Load(vstoPath).Root
         Using addin As RegistryKey = Registry.CurrentUser.CreateSubKey(AddinsKey & addinName)
             addin.SetValue("Manifest", New Uri(vstoPath).AbsoluteUri, RegistryValueKind.String)
             addin.SetValue("LoadBehavior", 3, RegistryValueKind.DWord)
