@@ -2,11 +2,6 @@ Imports Microsoft.Win32
 
 Public Class FormMain
     ''' <summary>
-    ''' Equals the value of DialogResult.OK, so it can be compared with what MessageBox.Show
-    ''' returns.
-    ''' </summary>
-    Private Const dlgOK As Integer = 1
-    ''' <summary>
     ''' Selects the edition. It picks the .vsto file, the trust entry, the add-in key name, the
     ''' mutex name, the UI culture and the home page, so all of these must change together.
     ''' </summary>
@@ -291,7 +286,7 @@ Public Class FormMain
         If CheckRegistry4VSTOruntime64Bit() OrElse CheckRegistry4VSTOruntime32Bit() Then
             'Continue with checking PPt Addin installation
         Else
-            If dlgOK = MessageBox.Show(My.Resources.PfaString.msgVstoInstallPrompt, My.Resources.PfaString.msgInfo, MessageBoxButtons.OKCancel, MessageBoxIcon.Asterisk) Then
+            If DialogResult.OK = MessageBox.Show(My.Resources.PfaString.msgVstoInstallPrompt, My.Resources.PfaString.msgInfo, MessageBoxButtons.OKCancel, MessageBoxIcon.Asterisk) Then
                 ' This blocks until setup.exe exits. Afterwards the handler returns without
                 ' installing the add-in, so the user clicks Install again once the runtime is
                 ' present.
@@ -341,7 +336,7 @@ Public Class FormMain
         If CheckRegistry4VSTOruntime64Bit() OrElse CheckRegistry4VSTOruntime32Bit() Then
             'Continue with checking PPt Addin installation
         Else
-            If dlgOK = MessageBox.Show(My.Resources.PfaString.msgVstoInstallPrompt, My.Resources.PfaString.msgInfo, MessageBoxButtons.OKCancel, MessageBoxIcon.Asterisk) Then
+            If DialogResult.OK = MessageBox.Show(My.Resources.PfaString.msgVstoInstallPrompt, My.Resources.PfaString.msgInfo, MessageBoxButtons.OKCancel, MessageBoxIcon.Asterisk) Then
                 If InstallVstoRuntimeViaSetupExe() Then
                     Me.Activate()
                     MessageBox.Show(My.Resources.PfaString.msgVstoInstallComplete, My.Resources.PfaString.msgInfo, MessageBoxButtons.OK, MessageBoxIcon.Asterisk)
